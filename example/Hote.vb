@@ -74,7 +74,7 @@ Public Module Hote
     End Function
 
     ''' <summary>Identifiant;Identifiant_ERP;Tache_Planifiee;Date_Debut_Tache;Date_Fin_Tache;OF code;Zone_Configurable_7;Zone_Configurable_2</summary>
-    Private Function Lire_Tache(sLigne As String) As Tache
+    Public Function Lire_Tache(sLigne As String) As Tache
         Dim arrChamps() As String = sLigne.Split(";"c)
         Dim oTache As New Tache With {
             .Identifiant = CInt(arrChamps(0)),
