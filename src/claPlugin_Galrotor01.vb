@@ -92,8 +92,8 @@ Public Class claPlugin_Galrotor01
             If Not f_Controler_Configuration() Then Exit Sub
         End If
         _Statut = eStatutActivationPlugin.EnService
-        ' The debug buffer is created once per Initialiser and is never cleared. Each .dbg file
-        ' therefore holds every run since the last initialisation.
+        ' The debug buffer is created once per Initialiser and cleared at the start of each run, so
+        ' each .dbg file holds that run only.
         _strDebug = New StringWriter
     End Sub
 
@@ -153,6 +153,7 @@ Public Class claPlugin_Galrotor01
             _FilePathTemp = Path.Combine(_oXMLConfig.Repertoire_Sortie, "~$" & _FileNameFinal)
 
             _Date_limite = Today.AddMonths(-1)
+            _strDebug.GetStringBuilder().Clear()
         Catch ex As Exception
             _Statut = eStatutActivationPlugin.Erreur
             _Message = "[Initialisation] " & ex.Message
@@ -227,13 +228,13 @@ Public Class claPlugin_Galrotor01
 
         'Ajouter la tâche courante
         _strDebug.WriteLine("Traitement ID_ERP : " & p_tache.Identifiant_ERP.ToString())
-        'Ouvrir un nouveau fichier si nécessaire (2 entités / plage de date de la tâche)
-        If Not _blnFichier_Ouvert Then f_Ouvrir_Nouveau_Fichier()
-
         If arr_ID_ERP.Length <> 2 Then
             _strDebug.WriteLine("----> ID_ERP : " & p_tache.Identifiant_ERP.ToString() & " Rejeté")
             Exit Sub
         End If
+
+        'Ouvrir un nouveau fichier si nécessaire (2 entités / plage de date de la tâche)
+        If Not _blnFichier_Ouvert Then f_Ouvrir_Nouveau_Fichier()
 
         _sw.AddValue(arr_ID_ERP(0))
         ' Everything from "#" on is dropped, so "0040#3" is written as "0040".

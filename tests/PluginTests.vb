@@ -57,9 +57,11 @@ Public Class PluginTests
 
         oPlugin.Demarrer_Traitement({Hote.Lire_Tache("8;F60-0004;True;2026-12-17 08:00;2026-12-17 09:00;;12345;P1")}.ToList())
         Assert.Equal({"F60;0004;8;17/12/2026 08:00;01/01/0001;12345;P1;17/12/2026"}, File.ReadAllLines(Fichier("export.txt")))
+        Assert.DoesNotContain("A11-0002-1", File.ReadAllText(Fichier("export.txt.dbg")))
 
         oPlugin = Plugin_EnService("vide.txt")
-        oPlugin.Demarrer_Traitement({Hote.Lire_Tache("4;A10-0001;False;2026-12-15 08:00;2026-12-15 10:00;;1234567;P1")}.ToList())
+        oPlugin.Demarrer_Traitement({"4;A10-0001;False;2026-12-15 08:00;2026-12-15 10:00;;1234567;P1",
+                                     "6;A11-0002-1;True;2026-12-16 08:00;2026-12-16 09:00;;1234567;P2"}.Select(AddressOf Hote.Lire_Tache).ToList())
         Assert.StartsWith("Aucune tâche ne correspond", oPlugin.Message)
         Assert.False(File.Exists(Fichier("vide.txt")))
     End Sub
