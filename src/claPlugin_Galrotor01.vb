@@ -79,8 +79,7 @@ Public Class claPlugin_Galrotor01
     End Property
 
     Public Function Creer_Formulaire_ConfigForm(ByRef Formulaire_Parent As Form) As IDirectPlanningPluginForm Implements IDirectPlanningPlugin.Creer_Formulaire_ConfigForm
-        Dim ofrm As New frmConfigPlugin_Galrotor01
-        Return ofrm
+        Return New frmConfigPlugin_Galrotor01
     End Function
 
     Public Sub Initialiser(p_config As String) Implements IDirectPlanningPlugin.Initialiser
