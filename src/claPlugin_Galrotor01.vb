@@ -140,7 +140,7 @@ Public Class claPlugin_Galrotor01
     ''' <param name="ListeTaches">Tâches à traiter</param>
     Private Sub f_Traitement(ListeTaches As List(Of Tache))
         Dim otache As Tache = Nothing
-        Dim tacheSuivante As Tache = Nothing
+        Dim derniereTacheOF As Tache = Nothing
         Dim DateFinOF As Date = Date.MinValue
         _blnFichier_Ouvert = False
         Try
@@ -171,13 +171,13 @@ Public Class claPlugin_Galrotor01
                 'Récupérer les dates du premier et dernier tronçon pour ce même n° d'OF
                 If otache.Entite(eNiveauEntite.ORDRE_FABRICATION) IsNot Nothing AndAlso
                         otache.Entite(eNiveauEntite.ORDRE_FABRICATION).EstValide Then
-                    'Récupérer la tâche suivante
-                    tacheSuivante = ListeTaches.FindAll(Function(x) x.Entite(eNiveauEntite.ORDRE_FABRICATION) IsNot Nothing AndAlso
+                    'Récupérer la dernière tâche de cet OF
+                    derniereTacheOF = ListeTaches.FindAll(Function(x) x.Entite(eNiveauEntite.ORDRE_FABRICATION) IsNot Nothing AndAlso
                                                             x.Entite(eNiveauEntite.ORDRE_FABRICATION).EstValide AndAlso
                                                             x.Entite(eNiveauEntite.ORDRE_FABRICATION).Code = otache.Entite(eNiveauEntite.ORDRE_FABRICATION).Code).
                         OrderBy(Function(x) x.Date_Debut_Tache).LastOrDefault
                     'Récupérer la date de fin
-                    If tacheSuivante IsNot Nothing Then DateFinOF = tacheSuivante.Date_Fin_Tache
+                    If derniereTacheOF IsNot Nothing Then DateFinOF = derniereTacheOF.Date_Fin_Tache
                 End If
 
                 '---TRAITEMENT
